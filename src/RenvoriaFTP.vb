@@ -27,7 +27,8 @@ Public Class RenvoriaFTP
             ftp.LicenseOwner = "SyvozaInformatique"
             ftp.LicenseKey = "YOUR-LICENSE-KEY"
             ftp.Protocol = FileTransferProtocol.SFTP
-            ftp.ServerValidation = SecureFTPServerValidationType.None
+            ftp.ServerValidation = SecureFTPServerValidationType.Automatic
+            ftp.KnownHosts.KnownHostsFile = gConfig.FTPKnownHostsFile
             ftp.ServerAddress = gConfig.FTPServer
             ftp.ServerPort = gConfig.FTPPort
             ftp.UserName = gConfig.FTPUser
@@ -80,7 +81,8 @@ Public Class RenvoriaFTP
             ftp.LicenseOwner = "SyvozaInformatique"
             ftp.LicenseKey = "YOUR-LICENSE-KEY"
             ftp.Protocol = FileTransferProtocol.SFTP
-            ftp.ServerValidation = SecureFTPServerValidationType.None
+            ftp.ServerValidation = SecureFTPServerValidationType.Automatic
+            ftp.KnownHosts.KnownHostsFile = gConfig.FTPKnownHostsFile
             ftp.ServerAddress = gConfig.FTPServer
             ftp.ServerPort = gConfig.FTPPort
             ftp.UserName = gConfig.FTPUser

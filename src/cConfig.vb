@@ -9,4 +9,6 @@ Public Class cConfig
     Public Property FTPUser As String = ConfigurationManager.AppSettings("FTPUser")
     Public Property FTPPassword As String = ConfigurationManager.AppSettings("FTPPassword")
     Public Property FTPUploadDirectory As String = ConfigurationManager.AppSettings("FTPUploadDirectory")
+    ' le fichier known_hosts qui porte la clé publique du serveur
+    Public Property FTPKnownHostsFile As String = ConfigurationManager.AppSettings("FTPKnownHostsFile")
 End Class

@@ -3,7 +3,7 @@
 # - PostgreSQL (Debian's) with the database shopdb, loaded anew from schema.sql;
 # - the TDS stand-in for SQL Server (TdsServer) on port 14330, in front of that database;
 # - an SFTP server (Debian's openssh-server) on port 2222, user sagesftp, SFTP only, with the
-#   upload folders under /home/sagesftp/upload.
+#   upload folders under /home/sagesftp/upload and its host key in /run/interfacesage/known_hosts.
 # The ports, users and passwords here are the ones that the .config files of tests/ and examples/
 # name. Run as root; run it again to start anew.
 set -e
@@ -33,6 +33,7 @@ echo 'sagesftp:sagesftp' | chpasswd
 mkdir -p /home/sagesftp/upload/Ventes /home/sagesftp/upload/Cogs /home/sagesftp/upload/Pmp
 chown -R sagesftp: /home/sagesftp/upload
 [ -f "$run/ssh_host_ed25519_key" ] || ssh-keygen -q -t ed25519 -N '' -f "$run/ssh_host_ed25519_key"
+echo "[127.0.0.1]:2222 $(cut -d' ' -f1,2 "$run/ssh_host_ed25519_key.pub")" > "$run/known_hosts"
 cat > "$run/sshd_config" <<CONF
 ListenAddress 127.0.0.1
 Port 2222

@@ -29,6 +29,11 @@ Public Class FtpTests
         def.gConfig.FTPPassword = "faux"
         Assert.False(RenvoriaFTP.Upload(Local("c.csv", "c"), "Cogs", result))
         Assert.StartsWith("Transfert de  - Erreur : ", result)
+
+        ' une clé d'hôte que le fichier known_hosts ne porte pas : ni envoi ni réception
+        def.gConfig = New cConfig With {.FTPKnownHostsFile = Local("known_hosts", "[127.0.0.1]:2222 ssh-ed25519 " & Convert.ToBase64String(New Byte(50) {}))}
+        Assert.False(RenvoriaFTP.Upload(Local("e.csv", "e"), "Cogs", result), result)
+        Assert.False(RenvoriaFTP.Download("upload/Cogs/b.csv", recu, result), result)
     End Sub
 
     <Fact>

@@ -1,6 +1,7 @@
 ' Stand-in for EnterpriseDT.Net.Ftp (edtFTPnet/PRO), the commercial secure FTP component, which is
 ' not served: SecureFTPConnection with the members that RenvoriaFTP uses, handing the SFTP transfer
-' on to SSH.NET. The component's licence check stays in force: no key is valid here, and only a
+' on to SSH.NET; with ServerValidation Automatic the server's host key must stand in the known_hosts
+' file of KnownHosts. The component's licence check stays in force: no key is valid here, and only a
 ' test's own call may let a connection past it (LicenseCheckSkippedByTests).
 Imports System.IO
 Imports Renci.SshNet
@@ -13,6 +14,7 @@ Namespace EnterpriseDT.Net.Ftp
 
     Public Enum SecureFTPServerValidationType
         None
+        Automatic
     End Enum
 
     Public Class SecureFTPConnection
@@ -34,6 +36,7 @@ Namespace EnterpriseDT.Net.Ftp
         Public Property UserName As String
         Public Property Password As String
         Public Property Timeout As Integer
+        Public ReadOnly Property KnownHosts As New Ssh.KnownHostsManager
 
         Public Sub Connect()
             ' no key was made for this stand-in, so none is valid
@@ -42,6 +45,10 @@ Namespace EnterpriseDT.Net.Ftp
             End If
             _client = New SftpClient(ServerAddress, ServerPort, UserName, Password)
             _client.ConnectionInfo.Timeout = TimeSpan.FromMilliseconds(Timeout)
+            If ServerValidation = SecureFTPServerValidationType.Automatic Then
+                Dim keys = KnownHosts.GetKeys(ServerAddress, ServerPort)
+                AddHandler _client.HostKeyReceived, Sub(s, e) e.CanTrust = keys.Contains(e.HostKeyName & " " & Convert.ToBase64String(e.HostKey))
+            End If
             _client.Connect()
         End Sub
 
@@ -80,6 +87,31 @@ Namespace EnterpriseDT.Net.Ftp
                 _client.Dispose()
             End If
         End Sub
+    End Class
+
+End Namespace
+
+Namespace EnterpriseDT.Net.Ftp.Ssh
+
+    Public Class KnownHostsManager
+
+        ''' <summary>
+        ''' An OpenSSH known_hosts file: a line a key, "names type base64", the names separated by
+        ''' commas, a host on another port than 22 written "[host]:port".
+        ''' </summary>
+        Public Property KnownHostsFile As String
+
+        ''' <summary>
+        ''' The keys ("type base64") that the file holds for the host.
+        ''' </summary>
+        Public Function GetKeys(host As String, port As Integer) As List(Of String)
+            Dim name = If(port = 22, host, String.Format("[{0}]:{1}", host, port))
+            Return (From l In File.ReadAllLines(KnownHostsFile)
+                    Let f = l.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+                    Where f.Length >= 3 AndAlso f(0).Split(","c).Contains(name)
+                    Select f(1) & " " & f(2)).ToList()
+        End Function
+
     End Class
 
 End Namespace
