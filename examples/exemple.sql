@@ -9,7 +9,8 @@ INSERT INTO dbo.Paiement (idCaisse, mode, typeCB, ref, montant) VALUES
     (10, 'emis', NULL, 'AV1', -30), (10, 'util', NULL, 'AC1', 25);
 INSERT INTO dbo.OptCompta (idMag, nomCompte, numCompte) VALUES
     (1, 'jnl', 'VT'), (1, 'anl', 'LYON'), (1, 'ca', '706000'), (1, 'esp', '530000'),
-    (1, 'cb', '511CB'), (1, 'ch', '511CH'), (1, 'av', '419AV'), (1, 'ac', '419AC');
+    (1, 'cb', '511CB'), (1, 'ch', '511CH'), (1, 'av', '419AV'), (1, 'ac', '419AC'),
+    (1, 'bq', '512000');
 INSERT INTO dbo.StatMag (idmag, date, totAchat) VALUES (1, '2026-03-14', 48.2);
 INSERT INTO dbo.StockMag (idArt, idMag, prixAchatMoy) VALUES (1, 119, 12.3), (2, 119, 7.25);
 INSERT INTO dbo.Categorie (id, nom) VALUES (1, 'Pulls');

@@ -148,6 +148,9 @@ Public Class SageGenerateCA
         For Each cbKey In csInfo.hashCB.Keys
             posDict(cbKey) = csInfo.hashCB(cbKey)
         Next
+        For Each lp In posDict.Keys
+            retStr.Append(optCC.GetLignesRemise(lp, posDict(lp)))
+        Next
 
         Return retStr.ToString
 

@@ -43,6 +43,18 @@ Public Class cOptComptaCC
         Return lignes.ToString
     End Function
 
+    ''' <summary>
+    ''' Les lignes de la remise en banque du règlement key : son compte au crédit et le compte de la
+    ''' banque ("bq") au débit, chacune terminée par un saut de ligne.
+    ''' </summary>
+    Public Function GetLignesRemise(key As String, montant As Double) As String
+        Dim lignes As New Text.StringBuilder
+        For Each ligne In {GetLigne(key, -montant, ""), GetLigne("bq", montant, "")}.Where(Function(l) l <> "")
+            lignes.AppendLine(ligne)
+        Next
+        Return lignes.ToString
+    End Function
+
     Private Function GetLigne(key As String, montant As Double, refAvoir As String) As String
         If montant = 0 OrElse Not _comptes.ContainsKey(key) Then
             Return ""

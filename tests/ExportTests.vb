@@ -30,7 +30,7 @@ Public Class ExportTests
         MagasinAvecCaisse(LYON, 10, True)
         MagasinAvecCaisse(def.MAG_INTERNET, 11, True)
         Comptes(LYON, "jnl", "VT", "anl", "A01", "ca", "706000", "caht", "707000", "tva", "445710", "esp", "530000",
-                "dep", "625000", "ch", "511CH", "di", "511DI", "cb", "511CB", "av", "419AV", "ac", "419AC")
+                "dep", "625000", "ch", "511CH", "di", "511DI", "cb", "511CB", "av", "419AV", "ac", "419AC", "bq", "512000")
         Comptes(def.MAG_INTERNET, "jnl", "VT", "ca", "706119")
         Paiement("esp", 40D)
         Paiement("cb", 50D, "cb")
@@ -46,7 +46,7 @@ Public Class ExportTests
         Dim result = ""
         Assert.True(New SageGenerateCA().GenerateCA(result, Jour, False), result)
 
-        ' avoirs émis 30, acomptes utilisés 25 : CA 120 - 5, HT 100 - 5 / 1,2
+        ' avoirs émis 30, acomptes utilisés 25 : CA 120 - 5, HT 100 - 5 / 1,2 ; puis les remises en banque
         Dim fichier = Temp("SYVOZA_VTES_20260314.csv")
         Assert.Equal("Le fichier " & Path.GetTempPath() & "\SYVOZA_VTES_20260314.csv a été généré", result)
         Assert.Equal({"Code journal;Date vente;Vide;Compte;Libelle;Debit;Credit;Ref Avoir;Code boutique;Code auxiliaire;Code analytique",
@@ -59,7 +59,11 @@ Public Class ExportTests
                       "VT;14/03/2026;;511DI;di Mag1;10.00;;;1;;A01",
                       "VT;14/03/2026;;511CB;cb Mag1;50.00;;;1;;A01",
                       "VT;14/03/2026;;419AV;av Mag1;;30.00;AV1;1;;A01",
-                      "VT;14/03/2026;;419AC;ac Mag1;25.00;;AC1;1;;A01"}, File.ReadAllLines(fichier))
+                      "VT;14/03/2026;;419AC;ac Mag1;25.00;;AC1;1;;A01",
+                      "VT;14/03/2026;;530000;esp Mag1;;40.00;;1;;A01", "VT;14/03/2026;;512000;bq Mag1;40.00;;;1;;A01",
+                      "VT;14/03/2026;;511CH;ch Mag1;;20.00;;1;;A01", "VT;14/03/2026;;512000;bq Mag1;20.00;;;1;;A01",
+                      "VT;14/03/2026;;511DI;di Mag1;;10.00;;1;;A01", "VT;14/03/2026;;512000;bq Mag1;10.00;;;1;;A01",
+                      "VT;14/03/2026;;511CB;cb Mag1;;50.00;;1;;A01", "VT;14/03/2026;;512000;bq Mag1;50.00;;;1;;A01"}, File.ReadAllLines(fichier))
     End Sub
 
     <Fact>
