@@ -129,7 +129,7 @@ Public Class StatMag
             If (Me._date <> value) Then
                 Me.SendPropertyChanging()
                 Me._date = value
-                Me.SendPropertyChanged("[date]")
+                Me.SendPropertyChanged("date")
             End If
         End Set
     End Property
