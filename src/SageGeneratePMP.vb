@@ -10,10 +10,10 @@ Public Class SageGeneratePMP
     Public Function GeneratePMP(ByRef result As String, genDate As Date, Optional transferAfter As Boolean = True) As Boolean
         Dim sb As New StringBuilder
         Using db As New dcCCSageDataContext(def.gCxString)
-            ' Exports one line per article of store 119 with idArt above zero, written as
+            ' Exports one line per article of the internet store with idArt above zero, written as
             ' "idArt;prixAchatMoy".
             Dim r = From s In db.StockMag
-                    Where s.idMag = 119 And s.idArt > 0
+                    Where s.idMag = MAG_INTERNET And s.idArt > 0
                     Select New With {.idArt = s.idArt, .prixAchatMoy = s.prixAchatMoy}
             For Each m In r
                 sb.AppendLine(String.Format("{0};{1}", m.idArt, m.prixAchatMoy))
