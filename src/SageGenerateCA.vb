@@ -60,7 +60,7 @@ Public Class SageGenerateCA
             Dim fileHeader = "Code journal;Date vente;Vide;Compte;Libelle;Debit;Credit;Ref Avoir;Code boutique;Code auxiliaire;Code analytique" + vbCrLf
             Dim fileStr = fileHeader + exportStrList.ToString()
             Dim fullFN = String.Format("{0}\SYVOZA_VTES_{1:yyyyMMdd}.csv", IO.Path.GetTempPath(), genDate)
-            My.Computer.FileSystem.WriteAllText(String.Format("{0}", fullFN), fileStr, False, Text.Encoding.Default)
+            My.Computer.FileSystem.WriteAllText(fullFN, fileStr, False, Text.Encoding.Default)
 
             ' transfert
             If transferAfter Then

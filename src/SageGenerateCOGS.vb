@@ -64,7 +64,7 @@ Public Class SageGenerateCOGS
         Dim final As String = String.Format("Date vente;Libelle;Montant;nom boutique" & vbCrLf & "{0}", sBof.ToString())
         ' One file per day; a rerun for the same date overwrites it.
         Dim fileName As String = String.Format("{0}\SYVOZA_COGS_{1:yyyyMMdd}.csv", Path.GetTempPath(), genDate)
-        My.Computer.FileSystem.WriteAllText(String.Format("{0}", fileName), final, False, System.Text.Encoding.Default)
+        My.Computer.FileSystem.WriteAllText(fileName, final, False, System.Text.Encoding.Default)
 
         If transferAfter Then
             ' On failure, result is left as Upload set it, and the file stays in the temp folder.

@@ -24,10 +24,10 @@ Public Class SageGeneratePMP
             result = "Aucune information à exporter"
             Return True
         End If
-        Dim s2 As String = "Code;PAM" & ControlChars.CrLf & sb.ToString()
+        Dim fileStr As String = "Code;PAM" & ControlChars.CrLf & sb.ToString()
         ' The file goes to the temp folder, so a second run for the same genDate overwrites it.
-        Dim dest$ = String.Format("{0}\SYVOZA_PMP_{1:yyyyMMdd}.csv", IO.Path.GetTempPath(), genDate)
-        My.Computer.FileSystem.WriteAllText(String.Format("{0}", dest$), s2, False, Encoding.Default)
+        Dim dest = String.Format("{0}\SYVOZA_PMP_{1:yyyyMMdd}.csv", IO.Path.GetTempPath(), genDate)
+        My.Computer.FileSystem.WriteAllText(dest, fileStr, False, Encoding.Default)
         If transferAfter Then
             ' If the upload fails, it returns False and result is not overwritten after the Upload
             ' call.

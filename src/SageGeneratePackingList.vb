@@ -16,7 +16,7 @@ Public Class SageGeneratePackingList
 			' The file is named after numero, or idBL when numero is empty, and replaces any
 			' existing file.
 			Dim num = IIf(String.IsNullOrEmpty(entete.numero), CStr(idBL), entete.numero)
-			Dim filePath = Path.Combine(String.Format("{0}\BL_{1}.csv", saveDirectory, num))
+			Dim filePath = String.Format("{0}\BL_{1}.csv", saveDirectory, num)
 			Using sw = New StreamWriter(filePath, False, Encoding.UTF8)
 				sw.WriteLine("Numéro;Date;Fournisseur;Catégorie;Quantité;Valorisation")
 				Dim enteteFacture = String.Format("{0};{1:d};{2}", entete.numero, entete.dateLivr, entete.raison_sociale)

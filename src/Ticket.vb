@@ -19,7 +19,7 @@ Public Class Ticket
         MyBase.New
         ' The attach and detach callbacks keep each line's Ticket reference in step as lines are
         ' added to or removed from this set.
-        Me._TicketLigne = New EntitySet(Of TicketLigne)(New Action(Of TicketLigne)(AddressOf Me.attach_TicketLigne), New Action(Of TicketLigne)(AddressOf Me.detach_TicketLigne))
+        Me._TicketLigne = New EntitySet(Of TicketLigne)(AddressOf Me.attach_TicketLigne, AddressOf Me.detach_TicketLigne)
         Me._Caisse = New EntityRef(Of Caisse)
     End Sub
 
